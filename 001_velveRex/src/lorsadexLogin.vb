@@ -128,6 +128,14 @@ Public Class lorsadexLogin
         txtParola.Select()
     End Sub
 
+    Private Sub butConectare_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles butConectare.Click
+        xCTread = New clsLoginThread(cboServer.Text, cboBazadeDate.Text, txtUtilizator.Text, txtParola.Text)
+        GroupBox1.Enabled = False
+        butConectare.Enabled = False
+        t = New System.Threading.Thread(AddressOf xCTread.ThreadProc)
+        t.Start()
+    End Sub
+
     Private Sub butInchidere_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles butInchidere.Click
         Me.Close()
     End Sub
