@@ -63,4 +63,16 @@ Module MessageBoxes
     Private Function MessageText(ByVal frm As Form) As String
         Return frm.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frm)
     End Function
+
+    ''' <summary>
+    ''' Pumps the form's messages until done gives True or 15 seconds pass.
+    ''' </summary>
+    Public Function WaitFor(ByVal done As Func(Of Boolean)) As Boolean
+        Dim tmEnd As Date = Now.AddSeconds(15)
+        While Not done() And Now < tmEnd
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        End While
+        Return done()
+    End Function
 End Module

@@ -526,7 +526,7 @@ Public Class TSqlSession
                     sb.Append(" cast(" & strExpr & " as text)")
                 End If
                 i = nEnd + 1 : Continue While
-            ElseIf u = "OBJECT_ID" Then
+            ElseIf u = "OBJECT_ID" AndAlso Nxt(1).Is1("(") Then
                 sb.Append(" (select object_id from sys_objects where name = ")
                 i += 2 : Continue While
             ElseIf u = "ISNULL" Then

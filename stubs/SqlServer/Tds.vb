@@ -115,6 +115,7 @@ Public Class TdsSession
         End Try
         EnvChange(1, strDb, "master")
         EnvChange(4, "4096", "4096")
+        bw.Write(New Byte() {&HE3, 8, 0, 7, 5, 9, 4, &HD0, 0, &H34, 0})   ' collation
         Dim prog() As Byte = Encoding.Unicode.GetBytes("SQL Server stand-in")
         bw.Write(CByte(&HAD))
         bw.Write(CUShort(1 + 4 + 1 + prog.Length + 4))
