@@ -464,7 +464,8 @@ Public Class TSqlSession
         For i As Integer = 0 To fromToks.Count - 2
             Dim strName As String = Tr(New List(Of Tok) From {fromToks(i)}).Trim(""""c)
             Dim nxt As Tok = fromToks(i + 1)
-            If (nxt.Kind = "W"c Or nxt.Kind = "Q"c) And Not {"ON", "WHERE", "LEFT", "RIGHT", "INNER", "JOIN", "OUTER", "CROSS", "AS"}.Contains(nxt.Text.ToUpper()) Then
+            Dim keywords() As String = {"ON", "WHERE", "LEFT", "RIGHT", "INNER", "JOIN", "OUTER", "CROSS", "AS"}
+            If (nxt.Kind = "W"c Or nxt.Kind = "Q"c) And Not keywords.Contains(nxt.Text.ToUpper()) And Not keywords.Contains(strName.ToUpper()) Then
                 If String.Equals(strName, strTarget, StringComparison.OrdinalIgnoreCase) Then strAlias = nxt.Text
                 If String.Equals(nxt.Text, strTarget, StringComparison.OrdinalIgnoreCase) Then strTable = strName
             End If
