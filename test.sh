@@ -3,6 +3,7 @@
 set -euo pipefail
 cd "$(dirname "$0")"
 dotnet build Security.sln
+mono stubs/WindowsRegistry/bin/Debug/net48/WindowsRegistry.exe
 data=$(mktemp -d)
 mono stubs/lorsadexAuthentication/bin/Debug/net48/lorsadexAuthentication.exe 8731 & auth=$!
 mono stubs/SqlServer/bin/Debug/net48/SqlServer.exe 14330 "$data" sa Parola1 Security Legacy & sql=$!

@@ -6,15 +6,14 @@ Public Class clsComputerInfo
     Friend Function GetProcessorId() As String
 		Dim strResult As String = ""
 
-		Dim selectQuery As SelectQuery = New SelectQuery("Win32_processor")
-
-		Dim search As ManagementObjectSearcher = New ManagementObjectSearcher(selectQuery)
 		Dim info As ManagementObject
 		Dim regExp As New System.Text.RegularExpressions.Regex("\s")
 
 		' On any error, the text gathered so far is returned, which may be empty.
 		Try
-			
+			Dim selectQuery As SelectQuery = New SelectQuery("Win32_processor")
+
+			Dim search As ManagementObjectSearcher = New ManagementObjectSearcher(selectQuery)
 			For Each info In search.Get()
 				strResult &= IIf(strResult = "", "", " ") & Trim(info("processorId").ToString())
 			Next
@@ -70,12 +69,12 @@ Public Class clsComputerInfo
 
 	Friend Function GetMotherBoardID() As String
 		Dim strProcessorId As String = ""
-		Dim selectQuery As SelectQuery = New SelectQuery("Win32_BaseBoard")
-		Dim search As ManagementObjectSearcher = New ManagementObjectSearcher(selectQuery)
 		Dim info As ManagementObject
 		Dim regExp As New System.Text.RegularExpressions.Regex("\s")
 
 		Try
+			Dim selectQuery As SelectQuery = New SelectQuery("Win32_BaseBoard")
+			Dim search As ManagementObjectSearcher = New ManagementObjectSearcher(selectQuery)
 			For Each info In search.Get()
 				strProcessorId &= IIf(strProcessorId = "", "", " ") & Trim(info("SerialNumber").ToString())
 			Next

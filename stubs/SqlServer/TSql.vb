@@ -253,6 +253,7 @@ Public Class TSqlSession
                     If Not bPart Then Exit While
                 End If
             End If
+            If nDepth = 0 And t.Is1("VALUES") Then bSelectSeen = True
             If t.Is1("(") Then nDepth += 1
             If t.Is1(")") Then nDepth -= 1
             If t.Is1("CASE") Then nCase += 1

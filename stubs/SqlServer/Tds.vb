@@ -269,7 +269,6 @@ Public Class TdsSession
             lstResults = tsql.Execute(strSql, dicParams)
         Catch ex As Exception
             strError = ex.Message
-            If Environment.GetEnvironmentVariable("SQLSTUB_DEBUG") <> "" Then Console.Error.WriteLine(strSql & vbLf & "  -> " & ex.ToString())
             lstResults = tsql.Results
         End Try
         For Each r In lstResults
