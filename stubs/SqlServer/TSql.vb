@@ -5,7 +5,6 @@
 Public Class Tok
     Public Kind As Char   ' W word, Q [quoted], S 'string', N number, V @variable, O operator
     Public Text As String
-    Public Pos As Integer
     Public Function Is1(ByVal s As String) As Boolean
         Return (Kind = "W"c Or Kind = "O"c) AndAlso String.Equals(Text, s, StringComparison.OrdinalIgnoreCase)
     End Function
@@ -158,13 +157,13 @@ Public Class TSqlSession
                     If j = 0 Then j = s.Length : Exit Do
                     If j < s.Length AndAlso s(j) = "'"c Then j += 1 Else Exit Do
                 Loop
-                lst.Add(New Tok With {.Kind = kind, .Text = s.Substring(i, j - i).TrimStart("N"c, "n"c), .Pos = i})
+                lst.Add(New Tok With {.Kind = kind, .Text = s.Substring(i, j - i).TrimStart("N"c, "n"c)})
                 i = j
                 Continue While
             ElseIf c = "["c Then
                 kind = "Q"c
                 j = s.IndexOf("]"c, i) + 1
-                lst.Add(New Tok With {.Kind = kind, .Text = s.Substring(i + 1, j - i - 2), .Pos = i})
+                lst.Add(New Tok With {.Kind = kind, .Text = s.Substring(i + 1, j - i - 2)})
                 i = j
                 Continue While
             ElseIf Char.IsDigit(c) Then
@@ -177,7 +176,7 @@ Public Class TSqlSession
             ElseIf j < s.Length AndAlso {"<>", "<=", ">=", "!="}.Contains(s.Substring(i, 2)) Then
                 j += 1
             End If
-            lst.Add(New Tok With {.Kind = kind, .Text = s.Substring(i, j - i), .Pos = i})
+            lst.Add(New Tok With {.Kind = kind, .Text = s.Substring(i, j - i)})
             i = j
         End While
         Return lst
@@ -373,9 +372,7 @@ Public Class TSqlSession
             Case "INSERT", "DELETE", "UPDATE"
                 Dim n As Integer = NewCommand(If(st.Kind = "UPDATE", TrUpdate(t), If(st.Kind = "INSERT", TrInsert(t), Tr(t))), sc.Vars).ExecuteNonQuery()
                 If Not sc.NoCount Then sc.Results.Add(CLng(n))
-            Case "CREATE", "ALTER"
-                ExecCreate(st)
-            Case "FUNCTION"
+            Case "CREATE", "ALTER", "FUNCTION"
                 ExecCreate(st)
             Case "RETURN"
                 Throw New ReturnSignal With {.Value = If(t.Count > 1, Scalar("select " & Tr(t.Skip(1).ToList()), sc.Vars), DBNull.Value)}
@@ -410,8 +407,7 @@ Public Class TSqlSession
                 Dim nAs As Integer = IndexTop(t, "AS")
                 Dim nOpen As Integer = t.FindIndex(Function(x) x.Is1("("))
                 Dim strParams As String = String.Join(",", t.Take(nAs).Skip(nOpen).Where(Function(x) x.Kind = "V"c).Select(Function(x) x.Text.TrimStart("@"c)))
-                Dim nBody As Integer = t(nAs + 1).Pos
-                NewCommand("insert or replace into main._udf values (@n, @p, @b)", New Dictionary(Of String, Object) From {{"n", strName}, {"p", strParams}, {"b", String.Join(" ", t.Skip(nAs + 1).Select(Function(x) If(x.Kind = "Q"c, "[" & x.Text & "]", If(x.Kind = "S"c, x.Text, x.Text))))}}).ExecuteNonQuery()
+                NewCommand("insert or replace into main._udf values (@n, @p, @b)", New Dictionary(Of String, Object) From {{"n", strName}, {"p", strParams}, {"b", String.Join(" ", t.Skip(nAs + 1).Select(Function(x) If(x.Kind = "Q"c, "[" & x.Text & "]", x.Text)))}}).ExecuteNonQuery()
         End Select
     End Sub
 
