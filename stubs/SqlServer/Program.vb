@@ -4,7 +4,8 @@
 ' through Mono.Data.Sqlite, one file a database, translating the T-SQL it receives (TSql.vb).
 ' Usage: SqlServer.exe <port> <data folder> <login> <password> <database> [<database> ...]
 ' The login is created with that password if the data folder has no login of that name; each
-' database is created empty if missing. Logins live in master.db of the data folder.
+' database is created empty if missing. Logins live in master.db of the data folder, a database
+' that sessions naming none use like any other.
 Module Program
     Public strDataFolder As String
 
@@ -23,7 +24,7 @@ Module Program
             cmd.Parameters.AddWithValue("@p", args(3))
             cmd.ExecuteNonQuery()
         End Using
-        For Each strDb As String In args.Skip(4)
+        For Each strDb As String In {"master"}.Concat(args.Skip(4))
             Using cn As New SqliteConnection("Data Source=" & Path.Combine(strDataFolder, strDb & ".db"))
                 cn.Open()
                 Dim cmd As New SqliteCommand("create table if not exists _udf (name text primary key, params text, body text);" &

@@ -46,16 +46,12 @@ Public Class TSqlSession
             Throw New Exception("Login failed for user '" & strUser & "'.")
         End If
         cn.Close()
-        If strDb <> "master" Then
-            If Not File.Exists(strFile) Then Throw New Exception("Cannot open database """ & strDb & """ requested by the login. The login failed." & vbCrLf & "Login failed for user '" & strUser & "'.")
-            cn = New SqliteConnection("Data Source=" & strFile)
-            cn.Open()
-            Run("attach database '" & strMaster.Replace("'", "''") & "' as master")
-            Run("create temp view sys_objects as select rowid as object_id, name, type from main.sqlite_master" &
-                " union all select -rowid, name, 'FN' from main._udf union all select -1000000 - rowid, name, 'TT' from main._types")
-        Else
-            cn.Open()
-        End If
+        If Not File.Exists(strFile) Then Throw New Exception("Cannot open database """ & strDb & """ requested by the login. The login failed." & vbCrLf & "Login failed for user '" & strUser & "'.")
+        cn = New SqliteConnection("Data Source=" & strFile)
+        cn.Open()
+        Run("attach database '" & strMaster.Replace("'", "''") & "' as master")
+        Run("create temp view sys_objects as select rowid as object_id, name, type from main.sqlite_master" &
+            " union all select -rowid, name, 'FN' from main._udf union all select -1000000 - rowid, name, 'TT' from main._types")
     End Sub
 
     Public ReadOnly Property Results As List(Of Object)
