@@ -23,5 +23,12 @@ Public Class DataTests
         Assert.Equal(0, lngId)
         Assert.Single(lstMessages)
         Assert.Equal(0, Exec("Select count(*) From adm_User Where NumeUtilizator = 'anulat'"))
+        ' With one connection in the pool, a second round only opens if the first gave it back.
+        Dim strPool As String = strConnect & ";Max Pool Size=1;Connect Timeout=2"
+        For i = 1 To 2
+            mUtil.FILL_DataReader(strPool, "Select 1").Close()
+            Assert.Null(mUtil.FILL_DataReader(strPool, "Select * From TabelInexistent"))
+            Assert.Null(mUtil.FILL_DataSet(strPool, "Select * From TabelInexistent"))
+        Next
     End Sub
 End Class

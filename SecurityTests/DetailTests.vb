@@ -90,6 +90,17 @@ Public Class DetailTests
         Assert.Equal("primul", Exec("Select Valoare From adm_Detalii Where Stare = 0 And IdTipDetaliu = 1 And IdPrincipal = " & lngId))
         Assert.Equal("al doilea", Exec("Select Valoare From adm_Detalii Where Stare = -1 And IdTipDetaliu = 1 And IdPrincipal = " & lngId))
         Assert.Equal(7, Exec("Select count(*) From adm_Detalii Where IdPrincipal = " & lngId))
+
+        ' A record with the box unchecked and no list items, loaded over the one shown.
+        Dim colGol As New clsControls(strDefinitii, strConnect, frm.Controls, mySettings)
+        txtDenumire.Text = "gol"
+        mySettings.strSave_GET_Id = " Select @Id = isnull(max(IdPrincipal),0) + 1 From adm_Detalii "
+        Assert.True(colGol.Salvare(strConnect, 7, mySettings, False))
+        colLoaded = New clsControls(strDefinitii, colGol.IdDet, strConnect, test2.frm.Controls, mySettings)
+        Assert.Equal("gol", test2.txtDenumire.Text)
+        Assert.False(test2.chkActiv.Checked)
+        Assert.Empty(test2.lvLista.CheckedItems)
+        Assert.Throws(Of Exception)(Sub() colLoaded = New clsControls("Select IdTipDetaliu From TabelInexistent", lngId, strConnect, test2.frm.Controls, mySettings))
     End Sub
 
     <Fact>

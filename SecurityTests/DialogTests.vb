@@ -78,5 +78,15 @@ Public Class DialogTests
             Assert.Empty(lstMessages)
             Assert.False(frm.Autentificat)
         End Using
+        ' The service goes away between the challenge and the code.
+        Using frm = NewAutentificare("ion", strAutentificareURL)
+            ShowDialogWith(frm, Sub()
+                                    frm.txtToken.Text = StrReverse(frm.txtChellenge.Text)
+                                    frm.strAutentificareURL = "http://localhost:8799/lorsadexAuthentication.asmx"
+                                    Assert.Single(CloseMessageBoxes(Sub() frm.butConectare.PerformClick()))
+                                    Assert.True(frm.Visible)
+                                End Sub)
+            Assert.False(frm.Autentificat)
+        End Using
     End Sub
 End Class

@@ -46,7 +46,7 @@ Public Class LoginTests
         Assert.False(xLogin.Conectat)
         NewUser("blocat", "secret3", 0)
         xLogin = New clsLoginThread(strServer, "Security", "blocat", "secret3")
-        Assert.Empty(CloseMessageBoxes(Sub() xLogin.ThreadProc()))
+        Assert.Equal({"Nu exista utilizator definit in baza de date !"}, CloseMessageBoxes(Sub() xLogin.ThreadProc()))
         Assert.False(xLogin.Conectat)
         Assert.Equal(-1, xLogin.IdUser)
     End Sub

@@ -14,7 +14,7 @@ Public Class RightsTests
         Dim frm As New lorsadexForm With {.Name = strName, .Text = strName, .AppName = "Stoc", .Child = Not bMdi, .IsMdiContainer = bMdi}
         Dim pnl As New Panel
         For Each strBut In butoane
-            pnl.Controls.Add(New Button With {.Name = strBut, .Text = strBut, .Enabled = False})
+            pnl.Controls.Add(New Button With {.Name = strBut, .Text = strBut})
         Next
         frm.Controls.Add(pnl)
         Return frm
@@ -42,8 +42,8 @@ Public Class RightsTests
         Dim BuildArticole = Function()
                                 Dim frm = NewForm("frmArticole", False, "butAdauga", "butSterge")
                                 Dim uc As New lorsadexUserControl With {.Name = "ucFiltre", .Operatie = "Filtre"}
-                                uc.Controls.Add(New Button With {.Name = "butCauta", .Enabled = False})
-                                uc.Controls.Add(New Button With {.Name = "butGoleste", .Enabled = False})
+                                uc.Controls.Add(New Button With {.Name = "butCauta"})
+                                uc.Controls.Add(New Button With {.Name = "butGoleste"})
                                 frm.Controls.Add(uc)
                                 Return frm
                             End Function
@@ -65,6 +65,10 @@ Public Class RightsTests
         Assert.False(dicArticole("butGoleste"))
         Assert.False(Open(NewForm("frmMain", True, "butAdmin"))("butAdmin"))
         Assert.Equal(nOperatii, Exec("Select count(*) From admOperatii"))
+
+        ' Rights that can't be loaded leave every button disabled.
+        Dim mCls As New clsMain With {.cnnSTR = strConnect.Replace("Security", "Lipsa"), .InitDrepturi = False}
+        Assert.Equal({False, False, False, False}, Open(BuildArticole()).Values)
     End Sub
 
     <Fact>

@@ -9,6 +9,8 @@ Public Class UtilTests
         Assert.Equal("doimilioanecincisutemii", mUtil.ConvertNumberinText(2500000))
         Assert.Equal("unmiliondouasutetreizecisipatrumiicincisutesasezecisisapte", mUtil.ConvertNumberinText(1234567))
         Assert.Equal("unsprezece", mUtil.ConvertNumberinText(11))
+        Assert.Equal("omiedouasutetreizecisipatru", mUtil.ConvertNumberinText(1234.5))
+        Assert.Equal("minusdouazecisicinci", mUtil.ConvertNumberinText(-25))
     End Sub
 
     <Fact>

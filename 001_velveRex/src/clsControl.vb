@@ -113,8 +113,8 @@ Public Class clsControl
     ''' Data kind is not touched here.
     ''' </summary>
     Public Sub New(ByVal IdTipDetaliu As Long, ByVal strConectare As String, ByVal Controls As Object, ByVal mySettings As clsDBSettings)
+        Dim connSQL As New SqlClient.SqlConnection(strConectare)
         Try
-            Dim connSQL As New SqlClient.SqlConnection(strConectare)
             connSQL.Open()
 
             Dim myCommand As SqlClient.SqlCommand
@@ -176,6 +176,7 @@ Public Class clsControl
             connSQL.Dispose()
             connSQL = Nothing
         Catch ex As Exception
+            connSQL.Close()
             Throw New Exception("Eroare aparuta in constructorul clasei clsControl !", ex)
         End Try
     End Sub
@@ -185,8 +186,8 @@ Public Class clsControl
     ''' there is no stored value, it uses the same defaults as the other constructor.
     ''' </summary>
     Public Sub New(ByVal IdTipDetaliu As Long, ByVal IdDetaliu As Long, ByVal strConectare As String, ByVal Controls As Object, ByVal mySettings As clsDBSettings)
+        Dim connSQL As New SqlClient.SqlConnection(strConectare)
         Try
-            Dim connSQL As New SqlClient.SqlConnection(strConectare)
             connSQL.Open()
 
             Dim myCommand As SqlClient.SqlCommand
@@ -221,6 +222,12 @@ Public Class clsControl
                     '21.05.2015
                     mvarUnic = CType(myReader("Unic"), Boolean)
                     mvarObject = modMain.GET_Control_from_Controls(CStr(myReader("NumeControl")), Controls)
+                    ' The items checked for an earlier record are cleared before this record's are checked.
+                    If mvarTip = clsUtil.TipValoare.Lista Then
+                        For Each lvi As System.Windows.Forms.ListViewItem In mvarObject.CheckedItems
+                            lvi.Checked = False
+                        Next
+                    End If
                     '11.05.2015 - modificare conditie IsDBNull(myReader("Valoare")) in loc de myReader("ValoareBool") = Nothing
                     If Not IsDBNull(myReader("Valoare")) Then
                         If mvarTip = clsUtil.TipValoare.Numeric Then
@@ -237,10 +244,8 @@ Public Class clsControl
                         End If
                         If mvarTip = clsUtil.TipValoare.Check Then
                             ' Only the exact text "True" checks the box. Any other stored value
-                            ' leaves Checked as it was, without setting it to False.
-                            If myReader("Valoare") = "True" Then
-                                mvarObject.Checked = True
-                            End If
+                            ' unchecks it.
+                            mvarObject.Checked = (myReader("Valoare") = "True")
                         End If
                         '15.07.2016
                         If mvarTip = clsUtil.TipValoare.Data Then
@@ -284,8 +289,7 @@ Public Class clsControl
                             ' only when IdDetaliu is zero or less.
                             mvarObject.Enabled = IIf(IdDetaliu > 0, False, True)
                         End If
-                        ' Unlike the definition-only constructor, the checked items are not
-                        ' cleared here.
+                        ' Its checked items were cleared above.
                         If mvarTip = clsUtil.TipValoare.Lista Then
                         End If
                     End If
@@ -300,6 +304,7 @@ Public Class clsControl
                 connSQL = Nothing
             End If
         Catch ex As Exception
+            connSQL.Close()
             Throw New Exception("Eroare aparuta in constructorul clasei clsControl !", ex)
         End Try
     End Sub

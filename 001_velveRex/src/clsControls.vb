@@ -43,8 +43,8 @@ Public Class clsControls
     Public Sub New(ByVal strSQL As String, ByVal strConectare As String, ByVal controls As Object, ByVal mySettings As clsDBSettings)
         MyBase.New()
 
+        Dim mSqlCn As New SqlClient.SqlConnection(strConectare)
         Try
-            Dim mSqlCn As New SqlClient.SqlConnection(strConectare)
             mSqlCn.Open()
 
             Dim mDataR As SqlClient.SqlDataReader
@@ -73,44 +73,49 @@ Public Class clsControls
             mSqlCn.Dispose()
             mSqlCn = Nothing
         Catch ex As Exception
+            mSqlCn.Close()
             Throw New Exception("Eroare aparuta in constructorul clasei !", ex)
         End Try
     End Sub
 
     Public Sub New(ByVal strSQL As String, ByVal IdDetaliu As Long, ByVal strConectare As String, ByVal controls As Object, ByVal mySettings As clsDBSettings)
         MyBase.New()
-        On Error Resume Next
         mvarIdDet = IdDetaliu
 
         Dim mSqlCn As New SqlClient.SqlConnection(strConectare)
-        mSqlCn.Open()
+        Try
+            mSqlCn.Open()
 
-        Dim mDataR As SqlClient.SqlDataReader
-        Dim mSqlCmd As SqlClient.SqlCommand
-        Dim mCtrl As clsControl
+            Dim mDataR As SqlClient.SqlDataReader
+            Dim mSqlCmd As SqlClient.SqlCommand
+            Dim mCtrl As clsControl
 
-        mSqlCmd = New SqlClient.SqlCommand(strSQL)
-        mSqlCmd.Connection = mSqlCn
+            mSqlCmd = New SqlClient.SqlCommand(strSQL)
+            mSqlCmd.Connection = mSqlCn
 
-        mDataR = mSqlCmd.ExecuteReader
+            mDataR = mSqlCmd.ExecuteReader
 
-        If Not mDataR Is Nothing Then
-            While mDataR.Read
-                mCtrl = New clsControl(mDataR.Item(0), IdDetaliu, strConectare, controls, mySettings)
-                Add(mCtrl)
-            End While
-            mDataR.Close()
-            mDataR = Nothing
-        End If
+            If Not mDataR Is Nothing Then
+                While mDataR.Read
+                    mCtrl = New clsControl(mDataR.Item(0), IdDetaliu, strConectare, controls, mySettings)
+                    Add(mCtrl)
+                End While
+                mDataR.Close()
+                mDataR = Nothing
+            End If
 
-        mSqlCmd.Connection = Nothing
-        mSqlCmd.Dispose()
-        mSqlCmd = Nothing
+            mSqlCmd.Connection = Nothing
+            mSqlCmd.Dispose()
+            mSqlCmd = Nothing
 
-        SqlClient.SqlConnection.ClearAllPools()
-        mSqlCn.Close()
-        mSqlCn.Dispose()
-        mSqlCn = Nothing
+            SqlClient.SqlConnection.ClearAllPools()
+            mSqlCn.Close()
+            mSqlCn.Dispose()
+            mSqlCn = Nothing
+        Catch ex As Exception
+            mSqlCn.Close()
+            Throw New Exception("Eroare aparuta in constructorul clasei !", ex)
+        End Try
 
         mySettings = Nothing
     End Sub

@@ -70,6 +70,7 @@ Public Class clsLoginThread
         Dim err As Boolean
         Dim Sql As String, ParolaBase64 As String
         Dim mCls As New dralaLio.clsMain
+        Dim mSqlCn As SqlClient.SqlConnection = Nothing
         ParolaBase64 = mCls.base64Encode(mParola)
 
         Try
@@ -77,7 +78,7 @@ Public Class clsLoginThread
             mIdUser = -1
             Do Until bRenunta Or err
 
-                Dim mSqlCn As New SqlClient.SqlConnection("UID=" & mUtilizator & ";PWD=" & mParola & ";SERVER=" & mServer & ";APP=;WSID=;DATABASE=" & mBazadeDate)
+                mSqlCn = New SqlClient.SqlConnection("UID=" & mUtilizator & ";PWD=" & mParola & ";SERVER=" & mServer & ";APP=;WSID=;DATABASE=" & mBazadeDate)
                 mSqlCn.Open()
 
 
@@ -98,11 +99,11 @@ Public Class clsLoginThread
 
         Catch ex As Exception
             err = False
+            If Not mSqlCn Is Nothing Then mSqlCn.Close()
         End Try
 
         Try
 
-            Dim mSqlCn As SqlClient.SqlConnection
             Dim mDataR As SqlClient.SqlDataReader
             Dim mSqlCmd As SqlClient.SqlCommand
             mIdUser = -1
@@ -134,7 +135,7 @@ Public Class clsLoginThread
 
                 mDataR = mSqlCmd.ExecuteReader
 
-                If Not mDataR Is Nothing Then
+                If mDataR.HasRows Then
                     While mDataR.Read
                         mIdUser = mDataR.Item(0)
                     End While
@@ -163,6 +164,7 @@ Public Class clsLoginThread
 
         Catch ex As Exception
             mConectat = False
+            If Not mSqlCn Is Nothing Then mSqlCn.Close()
             MsgBox(ex.Message, MsgBoxStyle.Critical, "net.ERP.Login")
         Finally
             RaiseEvent Thread_Finalizat()

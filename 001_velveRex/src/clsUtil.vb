@@ -23,8 +23,8 @@ Public Class clsUtil
         Lista = 6
     End Enum
     ''' <summary>
-    ''' Runs the query and hands back an open reader. Returns Nothing only on SqlException; any
-    ''' other exception reaches the caller.
+    ''' Runs the query and hands back an open reader that closes its connection when it is closed.
+    ''' Returns Nothing only on SqlException; any other exception reaches the caller.
     ''' </summary>
     Public Function FILL_DataReader(ByVal sSQLConexiune As String, ByVal strString As String) As SqlClient.SqlDataReader
         Dim SCN As SqlClient.SqlConnection
@@ -33,19 +33,21 @@ Public Class clsUtil
             SCN = New SqlClient.SqlConnection(sSQLConexiune)
             SCN.Open()
             SCD.Connection = SCN
-            ' The connection is left open because the returned reader still reads over it.
-            Dim SDR As SqlClient.SqlDataReader = SCD.ExecuteReader()
+            ' The connection is left open because the returned reader still reads over it; closing the
+            ' reader closes it.
+            Dim SDR As SqlClient.SqlDataReader = SCD.ExecuteReader(CommandBehavior.CloseConnection)
             FILL_DataReader = SDR
             SCD.Dispose()
             SCD = Nothing
         Catch ex As SqlClient.SqlException
             FILL_DataReader = Nothing
+            SCN.Close()
         End Try
 
     End Function
     ''' <summary>
     ''' Loads the whole result into one table named "Table". Returns Nothing on SqlException, and
-    ''' the connection is then left as it was.
+    ''' the connection is then closed.
     ''' </summary>
     Public Function FILL_DataSet(ByVal sSQLConexiune As String, ByVal strString As String) As DataSet
         Dim SCN As SqlClient.SqlConnection
@@ -67,6 +69,7 @@ Public Class clsUtil
             SCN = Nothing
         Catch ex As SqlClient.SqlException
             FILL_DataSet = Nothing
+            SCN.Close()
         End Try
     End Function
     Public Function ExecuteSqlTransaction(ByVal strConectare As String, ByVal strEXEC As String) As Long
@@ -176,8 +179,8 @@ Public Class clsUtil
         End Try
     End Function
     ''' <summary>
-    ''' Spells the number as joined Romanian words with no spaces, using up to four groups of three
-    ''' digits.
+    ''' Spells the whole part of the number as joined Romanian words with no spaces, using up to four
+    ''' groups of three digits, after "minus" for a negative number.
     ''' </summary>
     Public Function ConvertNumberinText(ByVal Number As Double) As String
         Dim mNumber As Double = Number
@@ -190,8 +193,8 @@ Public Class clsUtil
         Dim mPart As String
         Dim sRezultat As String = ""
         ' Str puts a leading space before a positive number, so Trim is needed before the length
-        ' is taken.
-        mString = Trim(Str(mNumber))
+        ' is taken. Only the digits of the whole part go into the groups.
+        mString = Trim(Str(Fix(Math.Abs(mNumber))))
         mLen = Len(mString)
         mMod = 0
         ' Cuts the digits into threes from the right. For 1234567: "567" is group 1, "234" is
@@ -209,7 +212,7 @@ Public Class clsUtil
             mPart = Mid(mString, CInt(mMod), mSoMan)
             sRezultat = Number_to_Text_3(mPart, mGroup) & sRezultat
         Next
-        ConvertNumberinText = sRezultat
+        ConvertNumberinText = IIf(Fix(mNumber) < 0, "minus", "") & sRezultat
     End Function
 
     ''' <summary>

@@ -15,7 +15,11 @@ Public Class frmAutentificareEntrust
         ' message is shown.
         If txtChellenge.Text = "" Then Return False
 
-        response = lorsadexA.ChallengeResponse(txtUtilizator.Text, txtToken.Text, Success)
+        Try
+            response = lorsadexA.ChallengeResponse(txtUtilizator.Text, txtToken.Text, Success)
+        Catch ex As Exception
+            response = ex.Message
+        End Try
 
         If Not Success Then
             MsgBox(response, MsgBoxStyle.Critical, "net.ERP.Autentificare")

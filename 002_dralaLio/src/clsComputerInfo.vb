@@ -104,6 +104,7 @@ Public Class clsComputerInfo
 			mRead.Close()
 			Conn.Close()
 		Catch ex As Exception
+			Conn.Close()
 			MsgBox(ex.Message)
 
 		End Try

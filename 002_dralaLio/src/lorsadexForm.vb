@@ -52,6 +52,8 @@ Public Class lorsadexForm
             Try
                 dicDrepturi = LoadDrepturi(mvarAppName & "." & Me.Name, "b")
             Catch
+                ' Rights that can't be loaded count as none.
+                dicDrepturi = New Dictionary(Of String, Integer)
             End Try
 
             AplicaDrepturi_Controls(Me.Controls)

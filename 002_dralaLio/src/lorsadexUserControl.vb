@@ -62,6 +62,8 @@ Public Class lorsadexUserControl
             Try
                 dicDrepturi = LoadDrepturi(strControlName, "b")
             Catch
+                ' Rights that can't be loaded count as none.
+                dicDrepturi = New Dictionary(Of String, Integer)
             End Try
 
 
