@@ -1,6 +1,6 @@
 ''' <summary>
 ''' The SQL Server stand-in that test.sh starts on 127.0.0.1,14330 (login sa, databases Security
-''' and Legacy), with the schema of 002_dralaLio/sql/Security.sql loaded once.
+''' and Legacy), with the schema of dralaLio/sql/Security.sql loaded once.
 ''' </summary>
 Module Db
     Public Const strServer As String = "127.0.0.1,14330"
@@ -10,7 +10,7 @@ Module Db
     Public Sub LoadSchema()
         If bSchema Then Return
         bSchema = True
-        Dim strFile As String = IO.Path.Combine(AppContext.BaseDirectory, "../../../../002_dralaLio/sql/Security.sql")
+        Dim strFile As String = IO.Path.Combine(AppContext.BaseDirectory, "../../../../dralaLio/sql/Security.sql")
         For Each strBatch In Text.RegularExpressions.Regex.Split(IO.File.ReadAllText(strFile), "^GO\s*$", Text.RegularExpressions.RegexOptions.Multiline)
             If strBatch.Trim() <> "" Then Exec(strBatch)
         Next
