@@ -58,7 +58,7 @@ Public Class ListViewColumnSorter
             ElseIf IsDate(objectX) And IsDate(objectY) Then
                 ' Dates are parsed with the current culture, the same one IsDate checked them
                 ' against.
-                compareResult = DateTime.Parse((objectX)).CompareTo(DateTime.Parse(objectY))
+                compareResult = DateTime.Parse(objectX).CompareTo(DateTime.Parse(objectY))
             Else
                 ' Text comparison is culture-aware and case-sensitive.
                 compareResult = String.Compare(objectX, objectY)

@@ -249,7 +249,7 @@ Public Class clsControl
                         End If
                         '15.07.2016
                         If mvarTip = clsUtil.TipValoare.Data Then
-                            mvarObject.value = (myReader("ValoareDate"))
+                            mvarObject.value = myReader("ValoareDate")
                             mvarObject.Enabled = True
                         End If
                         'lista
