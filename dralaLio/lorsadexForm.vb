@@ -62,7 +62,7 @@ Public Class lorsadexForm
     End Sub
     Private Sub AplicaDrepturi_Controls(xCtrls As Control.ControlCollection)
 
-        Dim poz As Button
+        Dim btnControl As Button
 
         For Each cc In xCtrls
             ' Controls inside a lorsadexUserControl are not visited, so their buttons keep their
@@ -71,13 +71,13 @@ Public Class lorsadexForm
                 AplicaDrepturi_Controls(cc.Controls)
             End If
             If TypeOf (cc) Is Button Then
-                poz = cc
+                btnControl = cc
                 ' Any button not named in the rights list is disabled, so with an empty list every
                 ' button is disabled.
-                If dicDrepturi.ContainsKey(poz.Name) Then
-                    poz.Enabled = True
+                If dicDrepturi.ContainsKey(btnControl.Name) Then
+                    btnControl.Enabled = True
                 Else
-                    poz.Enabled = False
+                    btnControl.Enabled = False
                 End If
             End If
 

@@ -289,19 +289,19 @@ Public Class clsUtil
                 ' A zero units digit ends the group, so 10 stays "zece".
                 If CLng(Mid(mNumber, 3, 1)) = 0 Then GoTo nimic
                 '-------------------------------------------------------
-                Dim gingas As String
+                Dim sLegatura As String
                 ' The joiner goes only after twenty and above. 25 gives "douazecisicinci" and 105
                 ' gives "unasutacinci".
-                If CLng(Mid(mNumber, 2, 1)) > 1 Then gingas = "si" Else gingas = ""
-                If CLng(Mid(mNumber, 3, 1)) = 1 Then sRezultat = sRezultat & gingas & "unu"
-                If CLng(Mid(mNumber, 3, 1)) = 2 Then sRezultat = sRezultat & gingas & "doi"
-                If CLng(Mid(mNumber, 3, 1)) = 3 Then sRezultat = sRezultat & gingas & "trei"
-                If CLng(Mid(mNumber, 3, 1)) = 4 Then sRezultat = sRezultat & gingas & "patru"
-                If CLng(Mid(mNumber, 3, 1)) = 5 Then sRezultat = sRezultat & gingas & "cinci"
-                If CLng(Mid(mNumber, 3, 1)) = 6 Then sRezultat = sRezultat & gingas & "sase"
-                If CLng(Mid(mNumber, 3, 1)) = 7 Then sRezultat = sRezultat & gingas & "sapte"
-                If CLng(Mid(mNumber, 3, 1)) = 8 Then sRezultat = sRezultat & gingas & "opt"
-                If CLng(Mid(mNumber, 3, 1)) = 9 Then sRezultat = sRezultat & gingas & "noua"
+                If CLng(Mid(mNumber, 2, 1)) > 1 Then sLegatura = "si" Else sLegatura = ""
+                If CLng(Mid(mNumber, 3, 1)) = 1 Then sRezultat = sRezultat & sLegatura & "unu"
+                If CLng(Mid(mNumber, 3, 1)) = 2 Then sRezultat = sRezultat & sLegatura & "doi"
+                If CLng(Mid(mNumber, 3, 1)) = 3 Then sRezultat = sRezultat & sLegatura & "trei"
+                If CLng(Mid(mNumber, 3, 1)) = 4 Then sRezultat = sRezultat & sLegatura & "patru"
+                If CLng(Mid(mNumber, 3, 1)) = 5 Then sRezultat = sRezultat & sLegatura & "cinci"
+                If CLng(Mid(mNumber, 3, 1)) = 6 Then sRezultat = sRezultat & sLegatura & "sase"
+                If CLng(Mid(mNumber, 3, 1)) = 7 Then sRezultat = sRezultat & sLegatura & "sapte"
+                If CLng(Mid(mNumber, 3, 1)) = 8 Then sRezultat = sRezultat & sLegatura & "opt"
+                If CLng(Mid(mNumber, 3, 1)) = 9 Then sRezultat = sRezultat & sLegatura & "noua"
                 '-------------------------------------------------------
 
             End If

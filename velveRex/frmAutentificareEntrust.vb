@@ -52,7 +52,7 @@ Public Class frmAutentificareEntrust
         Me.Hide()
     End Sub
 
-    Private Sub TextBox3_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtToken.KeyPress
+    Private Sub txtToken_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtToken.KeyPress
         ' Only digits and backspace get through; every other typed key is swallowed.
         If e.KeyChar = vbBack Then Return
         If IsNumeric(e.KeyChar) = False Then

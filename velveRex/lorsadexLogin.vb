@@ -18,7 +18,7 @@ Public Class lorsadexLogin
     Dim bRenunta As Boolean
     Dim bConectat As Boolean
 
-    Private WithEvents xCTread As clsLoginThread
+    Private WithEvents mLoginThread As clsLoginThread
     Dim t As System.Threading.Thread
 
     Private Event Conectat()
@@ -129,10 +129,10 @@ Public Class lorsadexLogin
     End Sub
 
     Private Sub butConectare_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles butConectare.Click
-        xCTread = New clsLoginThread(cboServer.Text, cboBazadeDate.Text, txtUtilizator.Text, txtParola.Text)
+        mLoginThread = New clsLoginThread(cboServer.Text, cboBazadeDate.Text, txtUtilizator.Text, txtParola.Text)
         GroupBox1.Enabled = False
         butConectare.Enabled = False
-        t = New System.Threading.Thread(AddressOf xCTread.ThreadProc)
+        t = New System.Threading.Thread(AddressOf mLoginThread.ThreadProc)
         t.Start()
     End Sub
 
@@ -145,7 +145,7 @@ Public Class lorsadexLogin
             bRenunta = True
             ' The worker is told to cancel before its thread is aborted. The inputs are re-enabled
             ' so the user can retry.
-            If Not xCTread Is Nothing Then xCTread.Renunta = True
+            If Not mLoginThread Is Nothing Then mLoginThread.Renunta = True
             GroupBox1.Enabled = True
             butConectare.Enabled = True
 
@@ -163,11 +163,11 @@ Public Class lorsadexLogin
     ''' <summary>
     ''' This may be raised off the UI thread, so control changes are marshalled through Invoke.
     ''' </summary>
-    Private Sub xCTread_Thread_Finalizat() Handles xCTread.Thread_Finalizat
+    Private Sub mLoginThread_Thread_Finalizat() Handles mLoginThread.Thread_Finalizat
         Try
             ' The flag is reset so the next attempt does not start out cancelled.
-            xCTread.Renunta = False
-            If Not xCTread.Conectat Then
+            mLoginThread.Renunta = False
+            If Not mLoginThread.Conectat Then
                 If Me.InvokeRequired = True Then
                     Me.Invoke(Sub() GroupBox1.Enabled = True)
                     Me.Invoke(Sub() butConectare.Enabled = True)
@@ -179,11 +179,11 @@ Public Class lorsadexLogin
                 End If
             Else
 
-                Me.Server = xCTread.Server
-                Me.BazadeDate = xCTread.BazadeDate
-                Me.User = xCTread.Utilizator
-                Me.Parola = xCTread.Parola
-                Me.IdUser = xCTread.IdUser
+                Me.Server = mLoginThread.Server
+                Me.BazadeDate = mLoginThread.BazadeDate
+                Me.User = mLoginThread.Utilizator
+                Me.Parola = mLoginThread.Parola
+                Me.IdUser = mLoginThread.IdUser
                 ' Hide, not Close: the properties stay readable, and FormClosing only saves the
                 ' settings when the form is closed later.
                 If Me.InvokeRequired = True Then
@@ -200,8 +200,8 @@ Public Class lorsadexLogin
     Private Sub lorsadexLogin_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.VisibleChanged
         Try
             If Me.Visible = False Then
-                If Not xCTread Is Nothing Then
-                    Dim res As Boolean = xCTread.Conectat
+                If Not mLoginThread Is Nothing Then
+                    Dim res As Boolean = mLoginThread.Conectat
                 End If
             End If
         Catch ex As Exception
